@@ -82,6 +82,10 @@ Public Class ReloadMe
         scaricasubito.Checked = My.Settings.instantdnl
 
 
+        ' The scan and download threads set the labels' text, and under Mono each change lays out
+        ' the whole form on that thread, while the window paints the info link from its own. The
+        ' controls keep fixed places, so the form's layout stays suspended.
+        Me.SuspendLayout()
         Dim th As New System.Threading.Thread(AddressOf t_palinsestoscan)
         th.Start()
 
@@ -266,6 +270,7 @@ Public Class ReloadMe
                 Loop
             Catch
             End Try
+            xmlstream.Close()
         End If
         Return True
     End Function
@@ -413,6 +418,7 @@ Public Class ReloadMe
                 puntat.nome = ann
                 puntat.url = lnk
                 puntat.piclnk = immagine.ImageLocation
+                puntat.nomeprogramma = palinsesto(programmi.SelectedIndex).nome
                 puntat.id_puntata = -1
                 puntat.id_programma = -1
                 listapuntate.Add(puntat)
@@ -436,18 +442,27 @@ Public Class ReloadMe
                 Dim str As StreamReader = Me.getfile(s1)
                 If Not str Is Nothing Then
                     Me.parse(str)
+                    str.Close()
                 End If
             Else
                 Dim lnk As String = palinsesto(pos).url
                 Dim str As StreamReader = getfile(lnk)
                 If Not str Is Nothing Then
                     Me.parse_web(str)
+                    str.Close()
                 End If
             End If
         End If
     End Sub
 
     Private Sub Downloader_FileDownloadSizeObtained(ByVal iFileSize As Long) Handles Downloader.FileDownloadSizeObtained
+        ' The download thread raises this and AmountDownloadedChanged. They run on the window's
+        ' thread, whose loop ticks Timer1 and paints what they change: under Mono, changes made
+        ' from another thread at every block race the window's painting.
+        If InvokeRequired Then
+            Invoke(New Action(Of Long)(AddressOf Downloader_FileDownloadSizeObtained), iFileSize)
+            Exit Sub
+        End If
         ' The bar maximum is set to the file size, so the byte counts from AmountDownloadedChanged
         ' map directly to bar values.
         Me.codapuntate(puntatacorr).barra.Maximum = CInt(iFileSize)
@@ -496,6 +511,10 @@ Public Class ReloadMe
     End Sub
 
     Private Sub Downloader_AmountDownloadedChanged(ByVal iNewProgress As Long) Handles Downloader.AmountDownloadedChanged
+        If InvokeRequired Then
+            Invoke(New Action(Of Long)(AddressOf Downloader_AmountDownloadedChanged), iNewProgress)
+            Exit Sub
+        End If
         Dim item As oggettoincoda
         item = codapuntate(puntatacorr)
         ' item is a copy of the structure, but barra is a reference to the same ProgressBar, so
@@ -505,7 +524,6 @@ Public Class ReloadMe
         scaricacoda.Enabled = False
         Me.Text = WebFileDownloader.FormatFileSize(iNewProgress) & " / " & WebFileDownloader.FormatFileSize(Me.codapuntate(Me.puntatacorr).barra.Maximum)
         velocita.Text = WebFileDownloader.FormatFileSize(iNewProgress) & " di " & WebFileDownloader.FormatFileSize(Me.codapuntate(Me.puntatacorr).barra.Maximum) & " - " & speed.ToString & "KB/s"
-        Application.DoEvents()
     End Sub
     Private speed As Double = 1
     Private x As Long = 0
@@ -639,8 +657,10 @@ Public Class ReloadMe
             Dim fstream As FileStream
             fstream = New FileStream(Me.percorsifile(puntatacorr), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
 
-            ' ID3 tags are written only when the download reports success.
+            ' ID3 tags are written only when the download reports success, once the file is closed
+            ' and all its bytes are on disk.
             If Downloader.DownloadFileWithProgress(Me.codapuntate(puntatacorr).url, fstream) Then
+                fstream.Close()
                 stato.Text = "Inserimento ID3..."
                 If File.Exists((Me.percorsifile(puntatacorr))) Then
                     Try
@@ -730,6 +750,7 @@ Public Class ReloadMe
                 bmp.Save(filepath)
             End If
         End If
+        HttpWResp.Close()
         Dim s As String
         Dim ms As MemoryStream
         Try
@@ -766,8 +787,10 @@ Public Class ReloadMe
 
     Private Sub pathchoose_Click(ByVal sender As Object, ByVal e As EventArgs) Handles pathchoose.Click
         Dim a As DialogResult = scegli.ShowDialog
-        percorso = scegli.SelectedPath.ToString
-        perc.Text = percorso
+        If a = DialogResult.OK Then
+            percorso = scegli.SelectedPath.ToString
+            perc.Text = percorso
+        End If
     End Sub
 
     Private Sub salva_Click(ByVal sender As Object, ByVal e As EventArgs) Handles salva.Click
@@ -817,7 +840,7 @@ Public Class ReloadMe
     End Sub
     Dim s As Boolean = False
 
-    Private Sub iconabarra_Click(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles iconabarra.Click
+    Private Sub iconabarra_Click(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles iconabarra.MouseClick
         If e.Button = Windows.Forms.MouseButtons.Left Then
             ' s is True while the window is hidden, and each left click toggles it.
             If s = True Then
@@ -889,7 +912,7 @@ ByVal ColumnIndex As Integer) As ProgressBar
     ''' Bars are separate child controls placed over column 1 of coda, so they must be moved by hand
     ''' when column widths change. This relies on codapuntate(i) matching row i.
     ''' </summary>
-    Public Sub barrefresh() Handles coda.ColumnWidthChanging
+    Public Sub barrefresh() Handles coda.ColumnWidthChanged
         If codapuntate.Count > 0 Then
             Dim pRct As Rectangle
             Dim i As Integer

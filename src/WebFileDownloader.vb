@@ -49,8 +49,8 @@ Public Class WebFileDownloader
 
 
     ''' <summary>
-    ''' The caller owns FS: it is written to but never closed here. Returns False on an exception or
-    ''' an unusable length, and True on completion or abort.
+    ''' The caller owns FS: it is written to but never closed here. Returns True on completion, and
+    ''' False on an exception, an unusable length or an abort.
     ''' </summary>
     Public Function DownloadFileWithProgress(ByVal URL As String, _
             ByVal FS As System.IO.FileStream) As Boolean
@@ -100,7 +100,7 @@ Public Class WebFileDownloader
                 'Cleanup
                 ST.Close()
                 running = False
-                Return True
+                Return False
             End If
 
 

@@ -19,7 +19,7 @@ Public Module Aiuto
         libera.Start()
         Dim porta As Integer = CType(libera.LocalEndpoint, IPEndPoint).Port
         libera.Stop()
-        Dim sito As New Sito.Sito(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sito.txt"))
+        Dim sito As New Sito.Sito(Path.Combine(Path.GetDirectoryName(GetType(Sito.Sito).Assembly.Location), "sito.txt"))
         sito.Avvia(porta)
         WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", porta)
         Impostazioni.update = False

@@ -264,10 +264,10 @@ Public Class Lavori
         f.puntate.SelectedIndex = 0
         Chiama(f, "accoda_DoppioClick", f.puntate, EventArgs.Empty)
         Assert.Equal("http://download.m2o.it/reloaded/1302.mp3", Coda(f)(0).url)
-        f.cerca.Text = "ALPHA"
-        Assert.Equal(2, f.puntate.Items.Count)
         Chiama(f, "cerca_click", f.cerca, EventArgs.Empty)
-        Assert.Equal("ALPHA", f.cerca.SelectedText)
+        Assert.Equal("8 DIC", f.cerca.SelectedText)
+        f.cerca.Text = ""
+        Assert.Equal(2, f.puntate.Items.Count)
         f.Close()
     End Sub
 

@@ -54,13 +54,7 @@ Public Class Lavori
     Public Sub ID3_scrive_i_frame_e_la_copertina()
         Prepara()
         Dim mp3 As String = Path.GetFullPath("prova.mp3")
-        Dim audio(417 * 8 - 1) As Byte
-        For i As Integer = 0 To audio.Length - 1 Step 417
-            audio(i) = &HFF
-            audio(i + 1) = &HFB
-            audio(i + 2) = &H90
-            audio(i + 3) = &HC4
-        Next
+        Dim audio As Byte() = New WebClient().DownloadData(PRIMA)
         File.WriteAllBytes(mp3, audio)
         Using b As New Bitmap(16, 16)
             b.SetPixel(3, 3, Color.Red)

@@ -82,9 +82,9 @@ Public Class ReloadMe
         scaricasubito.Checked = My.Settings.instantdnl
 
 
-        ' The scan and download threads set the labels' text, and under Mono each change lays out
-        ' the whole form on that thread, while the window paints the info link from its own. The
-        ' controls keep fixed places, so the form's layout stays suspended.
+        ' The download thread sets the labels' text, and under Mono each change lays out the whole
+        ' form on that thread, while the window paints the info link from its own. The controls
+        ' keep fixed places, so the form's layout stays suspended.
         Me.SuspendLayout()
         Dim th As New System.Threading.Thread(AddressOf t_palinsestoscan)
         th.Start()
@@ -160,7 +160,9 @@ Public Class ReloadMe
         Dim pal As programma
         Dim nome As String
         ' Ids 0 to 199 are requested one at a time. This runs on the thread started in main_Load,
-        ' so the form appears while the scan goes on.
+        ' so the form appears while the scan goes on. Its list and status changes run on the
+        ' window's thread through Invoke: under Mono, a control changed from here races the window
+        ' painting it.
         For i = 0 To 199
             nome = id2name(i)
             If Not nome.Equals("") Then
@@ -169,13 +171,13 @@ Public Class ReloadMe
                 pal.nome = nome
                 pal.url = "http://www.m2o.it/reloaded/index.php?id=" & i.ToString
                 palinsesto.Add(pal)
-                programmi.Items.Add("* " & nome)
+                Invoke(Sub() programmi.Items.Add("* " & nome))
             End If
-            status.Text = "SCANSIONE NUOVO PALINSESTO... " & i.ToString & "/200"
+            Invoke(Sub() status.Text = "SCANSIONE NUOVO PALINSESTO... " & i.ToString & "/200")
         Next
-        status.Text = "SCANSIONE VECCHIO PALINSESTO..."
+        Invoke(Sub() status.Text = "SCANSIONE VECCHIO PALINSESTO...")
         controllapalinsesto_OLD()
-        status.Text = "PRONTO"
+        Invoke(Sub() status.Text = "PRONTO")
     End Sub
 
     Private Function id2name(ByVal id As Integer) As String
@@ -554,9 +556,9 @@ Public Class ReloadMe
             item.id_programma = Me.listapuntatericerca(puntate.SelectedIndex).id_programma
             item.id_puntata = Me.listapuntatericerca(puntate.SelectedIndex).id_puntata
 
-            ' Only positive program ids resolve the MP3 link, and they do it here with one extra
-            ' request. Feed episodes carry their url already, with id_programma -1.
-            If item.id_programma > 0 Then
+            ' Site program ids, 0 and above, resolve the MP3 link, and they do it here with one
+            ' extra request. Feed episodes carry their url already, with id_programma -1.
+            If item.id_programma >= 0 Then
                 item.url = getmp3link(item.id_puntata)
                 item.piclnk = "http://www.m2o.it/images/v3/m2o-logo.jpg"
             Else
@@ -652,8 +654,12 @@ Public Class ReloadMe
             coda.Items(puntatacorr).BackColor = Color.Orange
             coda.Items(puntatacorr).ImageIndex = 1
             ' percorsifile is indexed by queue position. play and the tagging below read it at
-            ' puntatacorr, so one path is added per item, in order.
-            Me.percorsifile.Add(filepath)
+            ' puntatacorr, so one path is kept per item, in order: a cancelled run left its item's.
+            If puntatacorr < Me.percorsifile.Count Then
+                Me.percorsifile(puntatacorr) = filepath
+            Else
+                Me.percorsifile.Add(filepath)
+            End If
             Dim fstream As FileStream
             fstream = New FileStream(Me.percorsifile(puntatacorr), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
 
@@ -829,7 +835,9 @@ Public Class ReloadMe
             coda.Items.Add(item.nome)
             coda.Items(coda.Items.Count - 1).BackColor = Color.LightSkyBlue
             coda.Items(coda.Items.Count - 1).ImageIndex = 0
-            ' Restored items have a url but no ids, and a new bar is created for each row.
+            ' Restored items have a url and the site's cover but no ids, and a new bar is created
+            ' for each row.
+            item.piclnk = "http://www.m2o.it/images/v3/m2o-logo.jpg"
             item.barra = mettibarra(coda, coda.Items.Count - 1, 1)
             codapuntate.Add(item)
             codalabel.Text = codapuntate.Count.ToString & " Puntate in coda. Doppio click per rimuovere."
@@ -957,6 +965,7 @@ ByVal ColumnIndex As Integer) As ProgressBar
         If Not t Is Nothing Then
             t.Abort()
         End If
+        incorso = False
         svuota.Enabled = True
     End Sub
 End Class

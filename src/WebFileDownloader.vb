@@ -49,12 +49,14 @@ Public Class WebFileDownloader
 
 
     ''' <summary>
-    ''' The caller owns FS: it is written to but never closed here. Returns True on completion, and
-    ''' False on an exception, an unusable length or an abort.
+    ''' The caller owns FS: it is written to, and closed here only on an exception, such as the
+    ''' abort of the thread by Annulla tutto. Returns True on completion, and False on an
+    ''' exception, an unusable length or an abort.
     ''' </summary>
     Public Function DownloadFileWithProgress(ByVal URL As String, _
             ByVal FS As System.IO.FileStream) As Boolean
         Dim ReceivedBytes As Integer
+        Dim WRes As WebResponse = Nothing
         Try
             'Set current File
             mCurrentFile = GetFileName(URL)
@@ -63,7 +65,7 @@ Public Class WebFileDownloader
             ' Create a new WebRequest object to the mentioned URL. 
             Dim WR As WebRequest = WebRequest.Create(URL)
             ' The WebResponse will store the response of the WebRequest
-            Dim WRes As WebResponse = WR.GetResponse
+            WRes = WR.GetResponse
             ' An unknown length (-1), zero or one byte counts as failure, before running is set or
             ' any byte is read.
             If WRes.ContentLength > 1 Then
@@ -111,6 +113,9 @@ Public Class WebFileDownloader
             RaiseEvent FileDownloadComplete()
             Return True
         Catch ex As Exception
+            ' The response and the file are closed, or the connection and the file would stay busy.
+            If WRes IsNot Nothing Then WRes.Close()
+            FS.Close()
             RaiseEvent FileDownloadFailed()
             running = False
             Return False

@@ -35,19 +35,19 @@ Public Module Aiuto
         If azzera Then Impostazioni.path = ""
         Dim f As New ReloadMe.ReloadMe
         f.Show()
-        Attendi(Function() f.status.Text = "PRONTO", False)
+        Attendi(Function() f.status.Text = "PRONTO")
         Return f
     End Function
 
     ''' <summary>
-    ''' Waits for fatto, running the window's loop unless pompa is False.
+    ''' Waits for fatto, running the window's loop, which also runs what other threads Invoke.
     ''' </summary>
-    Public Sub Attendi(ByVal fatto As Func(Of Boolean), Optional ByVal pompa As Boolean = True)
+    Public Sub Attendi(ByVal fatto As Func(Of Boolean))
         Dim limite As Date = Date.Now.AddSeconds(60)
         Do Until fatto()
             Assert.True(Date.Now < limite, "Tempo scaduto")
-            If pompa Then Application.DoEvents()
-            Threading.Thread.Sleep(20)
+            Application.DoEvents()
+            Threading.Thread.Sleep(1)
         Loop
     End Sub
 

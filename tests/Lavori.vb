@@ -101,7 +101,7 @@ Public Class Lavori
     <Fact>
     Public Sub Scansione_elenca_i_programmi_del_sito()
         Dim f = Nuovo()
-        Assert.Equal({"* Alpha", "* Beta Mix", "* Gamma"}, f.programmi.Items.Cast(Of String).Where(Function(x) x.StartsWith("*")))
+        Assert.Equal({"* Zeta Radio", "* Alpha", "* Beta Mix", "* Gamma"}, f.programmi.Items.Cast(Of String).Where(Function(x) x.StartsWith("*")))
         f.Close()
     End Sub
 
@@ -109,7 +109,7 @@ Public Class Lavori
     Public Sub Vecchio_palinsesto_data_e_programmi()
         Dim f = Nuovo()
         Assert.Equal("14/12/2026", f.datapal.Text)
-        Assert.Equal({"Vecchio Delta", "Vecchio Epsilon"}, f.programmi.Items.Cast(Of String).Skip(3))
+        Assert.Equal({"Vecchio Delta", "Vecchio Epsilon"}, f.programmi.Items.Cast(Of String).Skip(4))
         f.Close()
     End Sub
 
@@ -166,6 +166,16 @@ Public Class Lavori
         Assert.Equal(Color.LightSkyBlue, f.coda.Items(2).BackColor)
         Assert.True(Coda(f)(2).barra.Visible)
         Assert.True(f.scaricacoda.Enabled)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Scaricare_una_puntata_del_programma_con_id_0()
+        Dim f = Nuovo()
+        Accoda(f, "* Zeta Radio", 0)
+        Assert.Equal("http://download.m2o.it/reloaded/1.mp3", Coda(f)(0).url)
+        Scarica(f)
+        Assert.Equal(Color.LightGreen, f.coda.Items(0).BackColor)
         f.Close()
     End Sub
 
@@ -237,6 +247,30 @@ Public Class Lavori
         f.Annullatutto.PerformClick()
         Assert.True(CType(Campo(f, "t"), Threading.Thread).Join(5000))
         Assert.True(f.svuota.Enabled)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Scaricare_dopo_aver_annullato_tutto_due_volte()
+        Dim f = Nuovo()
+        f.scaricasubito.Checked = True
+        Dim tutto = Sub()
+                        Attendi(Function() Chiama(f, "get_Downloader") IsNot Nothing AndAlso Chiama(f, "get_Downloader").IsRunning())
+                        f.Annullatutto.PerformClick()
+                        Assert.True(CType(Campo(f, "t"), Threading.Thread).Join(5000))
+                    End Sub
+        ' Each queuing starts the queue again at the cancelled episode.
+        Accoda(f, "* Zeta Radio", 0)
+        tutto()
+        Accoda(f, "* Alpha", 0)
+        tutto()
+        Accoda(f, "* Alpha", 1)
+        Attendi(Function() f.Text.EndsWith("Completato!"))
+        For Each mp3 As String In {Path.Combine("Zeta Radio", "Zeta della sera.mp3"), Path.Combine("Alpha", "Alpha del 1 dicembre.mp3"), Path.Combine("Alpha", "Alpha del 8 dicembre.mp3")}
+            Using t As TagLib.File = TagLib.File.Create(mp3)
+                Assert.Equal(Path.GetFileNameWithoutExtension(mp3), t.Tag.Title)
+            End Using
+        Next
         f.Close()
     End Sub
 
@@ -330,6 +364,19 @@ Public Class Lavori
         Assert.True(Coda(f)(0).barra.Visible And Coda(f)(1).barra.Visible)
         File.Delete("queue.ini")
         Assert.Equal("Devi prima salvare una coda!", Messaggio(Sub() f.carica.PerformClick()))
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Scaricare_una_coda_caricata()
+        Dim f = Nuovo()
+        File.WriteAllLines("queue.ini", {"Alpha del 1 dicembre", "Alpha", PRIMA})
+        f.carica.PerformClick()
+        Scarica(f)
+        Using t As TagLib.File = TagLib.File.Create(Path.Combine("Alpha", "Alpha del 1 dicembre.mp3"))
+            Assert.Equal("Alpha del 1 dicembre", t.Tag.Title)
+            Assert.Single(t.Tag.Pictures)
+        End Using
         f.Close()
     End Sub
 

@@ -86,7 +86,7 @@ Public Class ReloadMe
         ' form on that thread, while the window paints the info link from its own. The controls
         ' keep fixed places, so the form's layout stays suspended.
         Me.SuspendLayout()
-        Dim th As New System.Threading.Thread(AddressOf t_palinsestoscan)
+        th = New System.Threading.Thread(AddressOf t_palinsestoscan)
         th.Start()
 
         ' A saved path overrides the current directory set above. An empty path means none was
@@ -114,6 +114,9 @@ Public Class ReloadMe
         If Not Downloader Is Nothing Then
             Downloader.Abort()
         End If
+        ' The scan and the queue end with the window, which their Invoke calls need.
+        If Not th Is Nothing Then th.Abort()
+        If Not t Is Nothing Then t.Abort()
     End Sub
 
     Private Sub main_Close(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.FormClosing
@@ -134,9 +137,9 @@ Public Class ReloadMe
         My.Settings.Save()
         If saveonexit.Checked Then
             If Not codapuntate.Count = 0 Then
-                ' This writes coda.ini in the current directory, while salva and carica use
-                ' queue.ini.
-                Dim writer As StreamWriter = File.CreateText("coda.ini")
+                ' This writes queue.ini in the current directory, the file salva writes and carica
+                ' reads.
+                Dim writer As StreamWriter = File.CreateText("queue.ini")
                 Dim i As Integer
                 For i = 0 To codapuntate.Count - 1
                     Dim item As New oggettoincoda
@@ -160,9 +163,9 @@ Public Class ReloadMe
         Dim pal As programma
         Dim nome As String
         ' Ids 0 to 199 are requested one at a time. This runs on the thread started in main_Load,
-        ' so the form appears while the scan goes on. Its list and status changes run on the
-        ' window's thread through Invoke: under Mono, a control changed from here races the window
-        ' painting it.
+        ' so the form appears while the scan goes on. Its list and status changes, and those of
+        ' controllapalinsesto_OLD, run on the window's thread through Invoke: under Mono, a control
+        ' changed from here races the window painting it.
         For i = 0 To 199
             nome = id2name(i)
             If Not nome.Equals("") Then
@@ -255,7 +258,7 @@ Public Class ReloadMe
                     xmlstream.ReadLine()
 
                     If palin.nome = "data" Then
-                        datapal.Text = palin.url
+                        Invoke(Sub() datapal.Text = palin.url)
                     ElseIf palin.nome = "versione" Then
                         If My.Settings.update Then
                             ' StrComp is nonzero whenever the strings differ, so any version other
@@ -267,7 +270,7 @@ Public Class ReloadMe
                         End If
                     Else
                         palinsesto.Add(palin)
-                        programmi.Items.Add(palin.nome)
+                        Invoke(Sub() programmi.Items.Add(palin.nome))
                     End If
                 Loop
             Catch
@@ -293,7 +296,7 @@ Public Class ReloadMe
             myreqstring = WebRequest.Create(url)
             myresp = myreqstring.GetResponse
         Catch ex As Exception
-            status.Text = "ERRORE DI CONNESSIONE! Controlla la connessione a Internet!"
+            Invoke(Sub() status.Text = "ERRORE DI CONNESSIONE! Controlla la connessione a Internet!")
             Return Nothing
         End Try
 
@@ -458,9 +461,9 @@ Public Class ReloadMe
     End Sub
 
     Private Sub Downloader_FileDownloadSizeObtained(ByVal iFileSize As Long) Handles Downloader.FileDownloadSizeObtained
-        ' The download thread raises this and AmountDownloadedChanged. They run on the window's
+        ' The download thread raises this and the other Downloader events. They run on the window's
         ' thread, whose loop ticks Timer1 and paints what they change: under Mono, changes made
-        ' from another thread at every block race the window's painting.
+        ' from another thread race the window's painting.
         If InvokeRequired Then
             Invoke(New Action(Of Long)(AddressOf Downloader_FileDownloadSizeObtained), iFileSize)
             Exit Sub
@@ -479,6 +482,10 @@ Public Class ReloadMe
     End Sub
 
     Private Sub Downloader_FileDownloadComplete() Handles Downloader.FileDownloadComplete
+        If InvokeRequired Then
+            Invoke(New Action(AddressOf Downloader_FileDownloadComplete))
+            Exit Sub
+        End If
         Me.stato.Text = "Download completato."
         status.Text = "Dowload completato."
         Me.puntate.Enabled = True
@@ -492,6 +499,10 @@ Public Class ReloadMe
     End Sub
 
     Private Sub Downloader_DowloadAborted() Handles Downloader.DownloadAborted
+        If InvokeRequired Then
+            Invoke(New Action(AddressOf Downloader_DowloadAborted))
+            Exit Sub
+        End If
         Me.stato.Text = "Download Annullato."
         If codapuntate.Count > 0 Then
 
@@ -506,6 +517,10 @@ Public Class ReloadMe
     End Sub
 
     Private Sub Downloader_FileDownloadFailed() Handles Downloader.FileDownloadFailed
+        If InvokeRequired Then
+            Invoke(New Action(AddressOf Downloader_FileDownloadFailed))
+            Exit Sub
+        End If
         Me.status.Text = "ERRORE IN FASE DI DOWNLOAD! Controlla la connessione a Internet!"
         coda.Items(puntatacorr).BackColor = Color.Red
         coda.Items(puntatacorr).ImageIndex = 4
@@ -586,11 +601,16 @@ Public Class ReloadMe
         If codapuntate.Count >= 0 Then
             ' Only indices above 0 pass this check, so the first row is never removed here.
             If coda.SelectedIndices(0) > 0 Then
-                ' codapuntate is removed before coda.Items because SelectedIndices is read again
-                ' at each step. Removing the row first would change the index read afterwards.
+                ' codapuntate, and the path and index of a row already downloaded, are removed
+                ' before coda.Items because SelectedIndices is read again at each step. Removing
+                ' the row first would change the index read afterwards.
                 codapuntate(coda.SelectedIndices(0)).barra.Visible = False
                 codapuntate(coda.SelectedIndices(0)).barra.Dispose()
                 codapuntate.RemoveAt(coda.SelectedIndices(0))
+                If coda.SelectedIndices(0) < puntatacorr Then
+                    percorsifile.RemoveAt(coda.SelectedIndices(0))
+                    puntatacorr = puntatacorr - 1
+                End If
                 coda.Items.RemoveAt(coda.SelectedIndices(0))
                 codalabel.Text = codapuntate.Count.ToString & " Puntate in coda. Doppio click per rimuovere."
                 If codapuntate.Count = 0 Then
@@ -609,8 +629,12 @@ Public Class ReloadMe
     End Sub
 
     Dim t As System.Threading.Thread
+    Dim th As System.Threading.Thread
 
     Private Sub scaricacoda_click() Handles scaricacoda.Click
+        ' A running queue also fetches what is queued meanwhile, and a second run would share its
+        ' index.
+        If incorso Then Exit Sub
         status.Text = "Download coda..."
         Me.codalabel.Text = "Doppio click per riprodurre il file."
         t = New System.Threading.Thread(AddressOf Tscaricacoda)
@@ -626,8 +650,8 @@ Public Class ReloadMe
         incorso = True
         svuota.Enabled = False
         ' Count is read on every pass, so episodes queued during a download are also fetched.
-        ' puntatacorr keeps its value between runs and goes back to 0 only when the loop
-        ' completes.
+        ' puntatacorr keeps its value between runs and goes back to 0 when the loop completes or
+        ' clearcoda empties the queue.
         Do While puntatacorr < codapuntate.Count
 
             Dim nome As String = codapuntate(puntatacorr).nome
@@ -637,6 +661,9 @@ Public Class ReloadMe
             nome = nome.Replace("*", "_")
             nome = nome.Replace("?", "_")
             nome = nome.Replace("|", "_")
+            nome = nome.Replace("""", "_")
+            nome = nome.Replace("<", "_")
+            nome = nome.Replace(">", "_")
 
             If cartelle.Checked Then
                 Dim cartella As String = nomecartella(codapuntate(puntatacorr).prog)
@@ -651,8 +678,8 @@ Public Class ReloadMe
 
             Downloader = New WebFileDownloader()
 
-            coda.Items(puntatacorr).BackColor = Color.Orange
-            coda.Items(puntatacorr).ImageIndex = 1
+            Invoke(Sub() coda.Items(puntatacorr).BackColor = Color.Orange)
+            Invoke(Sub() coda.Items(puntatacorr).ImageIndex = 1)
             ' percorsifile is indexed by queue position. play and the tagging below read it at
             ' puntatacorr, so one path is kept per item, in order: a cancelled run left its item's.
             If puntatacorr < Me.percorsifile.Count Then
@@ -661,7 +688,7 @@ Public Class ReloadMe
                 Me.percorsifile.Add(filepath)
             End If
             Dim fstream As FileStream
-            fstream = New FileStream(Me.percorsifile(puntatacorr), FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.ReadWrite)
+            fstream = New FileStream(Me.percorsifile(puntatacorr), FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
 
             ' ID3 tags are written only when the download reports success, once the file is closed
             ' and all its bytes are on disk.
@@ -692,7 +719,9 @@ Public Class ReloadMe
         Me.Text = "Reloadme! " & version & " - Completato!"
         iconabarra.Icon = My.Resources.iconav
         iconabarra.Text = "Completato!"
-        iconabarra.ShowBalloonTip(4000, "ReloadMe!", "Download completati! Clicca per aprire la cartella.", ToolTipIcon.Info)
+        ' The balloon is a window, shown on the window's thread: under Mono, one shown from here
+        ' waits for that thread, which can be waiting for this one.
+        Invoke(Sub() iconabarra.ShowBalloonTip(4000, "ReloadMe!", "Download completati! Clicca per aprire la cartella.", ToolTipIcon.Info))
         annulla.Enabled = False
         scaricacoda.Enabled = False
         programmi.Enabled = True
@@ -944,6 +973,8 @@ ByVal ColumnIndex As Integer) As ProgressBar
         coda.Items.Clear()
         codapuntate.Clear()
         percorsifile.Clear()
+        ' A run cancelled with Annulla tutto resumes at its index; a new queue starts at its head.
+        puntatacorr = 0
     End Sub
 
     Private Sub play(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles coda.MouseClick

@@ -76,7 +76,7 @@ Public Class WebFileDownloader
                 Return False
             End If
             ' StreamLength is to store total bytes received and used to dispay the progress in the Progress Bar
-            Dim StreamLength As Integer
+            Dim StreamLength As Long
             ' Get the Stream returned from the response
             Dim ST As Stream = WRes.GetResponseStream
             running = True
@@ -102,6 +102,9 @@ Public Class WebFileDownloader
                 'Cleanup
                 ST.Close()
                 running = False
+                ' The next download with this object runs again. An Abort before it starts still
+                ' stops it.
+                stopflag = False
                 Return False
             End If
 
@@ -113,12 +116,14 @@ Public Class WebFileDownloader
             RaiseEvent FileDownloadComplete()
             Return True
         Catch ex As Exception
-            ' The response and the file are closed, or the connection and the file would stay busy.
-            If WRes IsNot Nothing Then WRes.Close()
+            ' The file is closed, or it would stay busy.
             FS.Close()
             RaiseEvent FileDownloadFailed()
             running = False
             Return False
+        Finally
+            ' The response is closed on every way out, or its connection would stay busy.
+            If WRes IsNot Nothing Then WRes.Close()
         End Try
     End Function
 

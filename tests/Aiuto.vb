@@ -81,7 +81,14 @@ Public Module Aiuto
     ''' </summary>
     Public Sub Scarica(ByVal f As ReloadMe.ReloadMe)
         f.scaricacoda.PerformClick()
-        Attendi(Function() f.Text.EndsWith("Completato!"))
+        Completato(f)
+    End Sub
+
+    ''' <summary>
+    ''' Waits for the end of the queue's run: its title, then its thread.
+    ''' </summary>
+    Public Sub Completato(ByVal f As ReloadMe.ReloadMe)
+        Attendi(Function() f.Text.EndsWith("Completato!") AndAlso Not CType(Campo(f, "t"), Threading.Thread).IsAlive)
     End Sub
 
     ''' <summary>

@@ -184,22 +184,26 @@ Public Class Lavori
         Dim f = Nuovo()
         Accoda(f, "* Gamma", 0)
         Accoda(f, "* Alpha", 1)
-        ' With "scarica subito", queuing starts the download of the whole queue.
+        ' With "scarica subito", queuing starts the download of the whole queue. A longer file of
+        ' the same name is replaced.
+        Dim mp3 As String = Path.Combine("Alpha", "Alpha del 1 dicembre.mp3")
+        Directory.CreateDirectory("Alpha")
+        File.WriteAllBytes(mp3, New Byte(2000000) {})
         f.scaricasubito.Checked = True
         Accoda(f, "* Alpha", 0)
-        Attendi(Function() f.Text.EndsWith("Completato!"))
+        Completato(f)
         Assert.Equal("Reloadme! 2.5.8 - Completato!", f.Text)
         Assert.Equal("Dowload di tutte le puntate completato!", f.status.Text)
         Assert.All(f.coda.Items.Cast(Of ListViewItem), Sub(r) Assert.Equal(Color.LightGreen, r.BackColor))
         Assert.True(File.Exists(Path.Combine("Gamma", "Gamma del 5 dicembre.mp3")))
         Assert.Equal(Color.FromArgb(0, 160, 0), Colore(f.iconabarra.Icon))
         Dim inviato As Byte() = New WebClient().DownloadData(PRIMA)
-        Dim mp3 As String = Path.Combine("Alpha", "Alpha del 1 dicembre.mp3")
         Using t As TagLib.File = TagLib.File.Create(mp3)
             Assert.Equal("Alpha del 1 dicembre", t.Tag.Title)
             Assert.Equal("Alpha", t.Tag.Album)
             Assert.Equal(TagLib.PictureType.FrontCover, Assert.Single(t.Tag.Pictures).Type)
             Assert.Equal(inviato, File.ReadAllBytes(mp3).Skip(CInt(t.InvariantStartPosition)).Take(inviato.Length))
+            Assert.Equal(inviato.Length, t.InvariantEndPosition - t.InvariantStartPosition)
         End Using
         f.Close()
     End Sub
@@ -233,7 +237,7 @@ Public Class Lavori
         Dim f = Lungo()
         f.annulla.PerformClick()
         Assert.Equal(Color.Red, f.coda.Items(0).BackColor)
-        Attendi(Function() f.Text.EndsWith("Completato!"))
+        Completato(f)
         ' No tags go into the part that was downloaded.
         Assert.Equal("Download Annullato.", f.stato.Text)
         Assert.Equal(Color.Red, f.coda.Items(0).BackColor)
@@ -242,11 +246,25 @@ Public Class Lavori
 
     <Fact>
     Public Sub Annullare_tutto()
-        Dim f = Lungo()
+        Dim f = Nuovo()
+        Accoda(f, "* Alpha", 0)
+        Accoda(f, "* Beta Mix", 0)
+        f.scaricacoda.PerformClick()
+        Attendi(Function() f.coda.Items(1).BackColor = Color.Orange)
+        Dim t As Threading.Thread = Campo(f, "t")
+        ' While the queue runs, "scarica coda" starts no second run.
+        Accoda(f, "* Gamma", 0)
+        f.scaricacoda.PerformClick()
+        Assert.Same(t, Campo(f, "t"))
         Assert.False(f.svuota.Enabled)
         f.Annullatutto.PerformClick()
-        Assert.True(CType(Campo(f, "t"), Threading.Thread).Join(5000))
+        Attendi(Function() Not t.IsAlive)
         Assert.True(f.svuota.Enabled)
+        ' A new queue starts at its first episode.
+        f.svuota.PerformClick()
+        Accoda(f, "* Gamma", 0)
+        Scarica(f)
+        Assert.Equal(Color.LightGreen, f.coda.Items(0).BackColor)
         f.Close()
     End Sub
 
@@ -257,7 +275,7 @@ Public Class Lavori
         Dim tutto = Sub()
                         Attendi(Function() Chiama(f, "get_Downloader") IsNot Nothing AndAlso Chiama(f, "get_Downloader").IsRunning())
                         f.Annullatutto.PerformClick()
-                        Assert.True(CType(Campo(f, "t"), Threading.Thread).Join(5000))
+                        Attendi(Function() Not CType(Campo(f, "t"), Threading.Thread).IsAlive)
                     End Sub
         ' Each queuing starts the queue again at the cancelled episode.
         Accoda(f, "* Zeta Radio", 0)
@@ -265,7 +283,7 @@ Public Class Lavori
         Accoda(f, "* Alpha", 0)
         tutto()
         Accoda(f, "* Alpha", 1)
-        Attendi(Function() f.Text.EndsWith("Completato!"))
+        Completato(f)
         For Each mp3 As String In {Path.Combine("Zeta Radio", "Zeta della sera.mp3"), Path.Combine("Alpha", "Alpha del 1 dicembre.mp3"), Path.Combine("Alpha", "Alpha del 8 dicembre.mp3")}
             Using t As TagLib.File = TagLib.File.Create(mp3)
                 Assert.Equal(Path.GetFileNameWithoutExtension(mp3), t.Tag.Title)
@@ -279,7 +297,7 @@ Public Class Lavori
         Dim f = Lungo()
         Attendi(Function() Regex.IsMatch(f.iconabarra.Text, "^Reloadme! 2\.5\.8\r?\n1/1 \d+KB/s$"))
         f.annulla.PerformClick()
-        Attendi(Function() f.Text.EndsWith("Completato!"))
+        Completato(f)
         f.Close()
     End Sub
 
@@ -314,6 +332,18 @@ Public Class Lavori
         Assert.Equal(1, f.coda.Items.Count)
         Assert.Equal(PRIMA, Assert.Single(Coda(f)).url)
         Assert.True(barra.IsDisposed)
+        ' A downloaded row removed during the download of a later one.
+        Accoda(f, "* Alpha", 1)
+        Accoda(f, "* Beta Mix", 0)
+        Accoda(f, "* Gamma", 0)
+        f.scaricacoda.PerformClick()
+        Attendi(Function() f.coda.Items(2).BackColor = Color.Orange)
+        f.coda.Items(1).Selected = True
+        Chiama(f, "elimina_doppioclick", f.coda, EventArgs.Empty)
+        f.annulla.PerformClick()
+        Completato(f)
+        Assert.Equal({Color.LightGreen, Color.Red, Color.LightGreen}, f.coda.Items.Cast(Of ListViewItem).Select(Function(r) r.BackColor))
+        Assert.Equal({"Alpha del 1 dicembre", "Beta Mix maratona", "Gamma del 5 dicembre"}, CType(Campo(f, "percorsifile"), List(Of String)).Select(Function(p) Path.GetFileNameWithoutExtension(p)))
         f.Close()
     End Sub
 
@@ -393,7 +423,7 @@ Public Class Lavori
         Assert.True(Impostazioni.update)
         Assert.True(Impostazioni.instantdnl)
         Assert.True(Impostazioni.saveonxit)
-        Assert.Equal({"Delta numero uno", "Vecchio Delta", "http://palinsesto.example/mp3/delta1.mp3"}, File.ReadAllLines("coda.ini"))
+        Assert.Equal({"Delta numero uno", "Vecchio Delta", "http://palinsesto.example/mp3/delta1.mp3"}, File.ReadAllLines("queue.ini"))
     End Sub
 
     <Fact>

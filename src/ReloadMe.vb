@@ -185,29 +185,29 @@ Public Class ReloadMe
 
     Private Function id2name(ByVal id As Integer) As String
         Try
-            Dim reqString As WebRequest = WebRequest.Create("http://www.m2o.it/reloaded/index.php?id=" & id.ToString)
+            Dim req As WebRequest = WebRequest.Create("http://www.m2o.it/reloaded/index.php?id=" & id.ToString)
 
-            Dim res As WebResponse = reqString.GetResponse
-            Dim sr8 As StreamReader = New StreamReader(res.GetResponseStream)
+            Dim res As WebResponse = req.GetResponse
+            Dim reader As StreamReader = New StreamReader(res.GetResponseStream)
 
-            Dim s As String = sr8.ReadToEnd
+            Dim s As String = reader.ReadToEnd
 
-            reqString.Abort()
+            req.Abort()
             res.Close()
             ' The show name is the text between the first <h3> and the next </h3>. Any failure,
             ' such as no response or a missing tag, ends in the Catch and returns "", which
             ' t_palinsestoscan treats as "no show at this id".
             Dim posinizio As Integer = s.IndexOf("<h3>") + 4
             Dim posfine As Integer = s.IndexOf("</h3>", posinizio)
-            Dim code1 As String = s.Substring(posinizio, posfine - posinizio)
-            code1 = code1.Trim
+            Dim nome As String = s.Substring(posinizio, posfine - posinizio)
+            nome = nome.Trim
             ' Only the part before the first hyphen is kept. For example, "Name - subtitle"
             ' becomes "Name".
-            If code1.Contains("-") Then
-                code1 = code1.Substring(0, code1.IndexOf("-"))
-                code1 = code1.Trim
+            If nome.Contains("-") Then
+                nome = nome.Substring(0, nome.IndexOf("-"))
+                nome = nome.Trim
             End If
-            Return code1
+            Return nome
         Catch ex As Exception
             Return ""
         End Try
@@ -216,22 +216,22 @@ Public Class ReloadMe
 
     Private Function getmp3link(ByVal id) As String
         Try
-            Dim reqString As WebRequest = WebRequest.Create("http://www.m2o.it/reloaded/index.php?idaudio=" & id.ToString)
+            Dim req As WebRequest = WebRequest.Create("http://www.m2o.it/reloaded/index.php?idaudio=" & id.ToString)
 
-            Dim res As WebResponse = reqString.GetResponse
-            Dim sr8 As StreamReader = New StreamReader(res.GetResponseStream)
-            Dim s As String = sr8.ReadToEnd
+            Dim res As WebResponse = req.GetResponse
+            Dim reader As StreamReader = New StreamReader(res.GetResponseStream)
+            Dim s As String = reader.ReadToEnd
 
-            reqString.Abort()
+            req.Abort()
             res.Close()
 
             ' The link runs from this prefix up to the next double quote. If the prefix is absent,
             ' IndexOf returns -1, the next call throws, and the Catch returns "".
             Dim posinizio As Integer = s.IndexOf("http://download.m2o.it")
             Dim posfine As Integer = s.IndexOf("""", posinizio)
-            Dim code1 As String = s.Substring(posinizio, posfine - posinizio)
-            code1 = code1.Trim
-            Return code1
+            Dim link As String = s.Substring(posinizio, posfine - posinizio)
+            link = link.Trim
+            Return link
         Catch ex As Exception
             Return ""
         End Try
@@ -241,7 +241,6 @@ Public Class ReloadMe
     Public Function controllapalinsesto_OLD() As Boolean
         Dim linea As String
         Dim lineana As String = ""
-        Dim version1 As String = version
 
         Dim xmlstream As StreamReader = getfile(paladdress)
         If Not xmlstream Is Nothing Then
@@ -263,8 +262,8 @@ Public Class ReloadMe
                         If My.Settings.update Then
                             ' StrComp is nonzero whenever the strings differ, so any version other
                             ' than the running one triggers the notice, not only a newer one.
-                            If StrComp(palin.url, version1) Then
-                                updatenotify.updtext.Text = "Disponibile nuova versione!" & vbNewLine & "In uso: " & version1 & vbNewLine & "Nuova: " & palin.url & vbNewLine & "Dai cazzo SCARICALAAA!"
+                            If StrComp(palin.url, version) Then
+                                updatenotify.updtext.Text = "Disponibile nuova versione!" & vbNewLine & "In uso: " & version & vbNewLine & "Nuova: " & palin.url & vbNewLine & "Dai cazzo SCARICALAAA!"
                                 updatenotify.ShowDialog()
                             End If
                         End If
@@ -290,19 +289,17 @@ Public Class ReloadMe
     Private Function getfile(ByVal url As String) As System.IO.StreamReader
         Dim riga As String = ""
         Dim i As Integer = 0
-        Dim myreqstring As WebRequest
+        Dim myreq As WebRequest
         Dim myresp As WebResponse
         Try
-            myreqstring = WebRequest.Create(url)
-            myresp = myreqstring.GetResponse
+            myreq = WebRequest.Create(url)
+            myresp = myreq.GetResponse
         Catch ex As Exception
             Invoke(Sub() status.Text = "ERRORE DI CONNESSIONE! Controlla la connessione a Internet!")
             Return Nothing
         End Try
 
-        Dim receiveStream1 As StreamReader = New StreamReader(myresp.GetResponseStream)
-
-        Return receiveStream1
+        Return New StreamReader(myresp.GetResponseStream)
     End Function
 
     Private Function getfile1(ByVal name As String) As StreamReader
@@ -317,16 +314,16 @@ Public Class ReloadMe
     ''' </summary>
     Private Function exists(ByVal url As String) As Boolean
 
-        Dim myreqstring As WebRequest
+        Dim myreq As WebRequest
         Dim myresp As WebResponse
         Try
-            myreqstring = WebRequest.Create(url)
+            myreq = WebRequest.Create(url)
 
-            myresp = myreqstring.GetResponse
+            myresp = myreq.GetResponse
         Catch ex As Exception
             Return False
         End Try
-        myreqstring.Abort()
+        myreq.Abort()
         myresp.Close()
         Return True
     End Function
@@ -498,9 +495,9 @@ Public Class ReloadMe
         coda.Items(puntatacorr).ImageIndex = 1
     End Sub
 
-    Private Sub Downloader_DowloadAborted() Handles Downloader.DownloadAborted
+    Private Sub Downloader_DownloadAborted() Handles Downloader.DownloadAborted
         If InvokeRequired Then
-            Invoke(New Action(AddressOf Downloader_DowloadAborted))
+            Invoke(New Action(AddressOf Downloader_DownloadAborted))
             Exit Sub
         End If
         Me.stato.Text = "Download Annullato."
@@ -875,17 +872,17 @@ Public Class ReloadMe
         reader.Close()
         iconabarra.Icon = My.Resources.iconab
     End Sub
-    Dim s As Boolean = False
+    Dim nascosta As Boolean = False
 
     Private Sub iconabarra_Click(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles iconabarra.MouseClick
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            ' s is True while the window is hidden, and each left click toggles it.
-            If s = True Then
+            ' nascosta is True while the window is hidden, and each left click toggles it.
+            If nascosta = True Then
                 Me.Show()
-                s = Not s
+                nascosta = Not nascosta
             Else
                 Me.Hide()
-                s = Not s
+                nascosta = Not nascosta
             End If
         End If
         If e.Button = Windows.Forms.MouseButtons.Right Then
@@ -893,7 +890,7 @@ Public Class ReloadMe
         End If
     End Sub
 
-    Private Sub ballon_click() Handles iconabarra.BalloonTipClicked
+    Private Sub balloon_click() Handles iconabarra.BalloonTipClicked
         ' This opens the base download folder, not the per-show subfolder.
         System.Diagnostics.Process.Start("explorer.exe", percorso)
     End Sub
@@ -923,7 +920,7 @@ Public Class ReloadMe
     Public Function mettibarra(ByRef pListView As ListView, ByVal ListViewItemIndex As Integer, _
 ByVal ColumnIndex As Integer) As ProgressBar
 
-        Dim pLVI As New ProgressBar
+        Dim barra As New ProgressBar
         Dim pRct As Rectangle
 
         ' get rectangle of a subitem by the specified index
@@ -938,11 +935,11 @@ ByVal ColumnIndex As Integer) As ProgressBar
         End If
 
         ' place progress bar in listview rectangle
-        pLVI.Parent = pListView
-        pLVI.SetBounds(pRct.X, pRct.Y, pRct.Width, pRct.Height)
-        pLVI.Visible = True
+        barra.Parent = pListView
+        barra.SetBounds(pRct.X, pRct.Y, pRct.Width, pRct.Height)
+        barra.Visible = True
 
-        Return pLVI
+        Return barra
 
     End Function
     ''' <summary>
@@ -992,7 +989,7 @@ ByVal ColumnIndex As Integer) As ProgressBar
         Dialog1.Show()
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Annullatutto.Click
+    Private Sub Annullatutto_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Annullatutto.Click
         If Not t Is Nothing Then
             t.Abort()
         End If

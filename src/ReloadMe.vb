@@ -68,8 +68,8 @@ Public Class ReloadMe
     Private Sub main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         scegli.RootFolder = Environment.SpecialFolder.Desktop
-        perc.Text = Environment.CurrentDirectory.ToString
-        percorso = Environment.CurrentDirectory.ToString
+        perc.Text = Environment.CurrentDirectory
+        percorso = Environment.CurrentDirectory
 
         If My.Settings.firstrun Then
             iconabarra.ShowBalloonTip(4000, "ReloadMe!", "Clicca sull'icona per far apparire/scomparie la finestra principale." & vbNewLine & _
@@ -142,13 +142,9 @@ Public Class ReloadMe
                 Dim writer As StreamWriter = File.CreateText("queue.ini")
                 Dim i As Integer
                 For i = 0 To codapuntate.Count - 1
-                    Dim item As New oggettoincoda
-                    item.nome = codapuntate(i).nome
-                    item.prog = codapuntate(i).prog
-                    item.url = codapuntate(i).url
                     ' Each item is written as three lines, nome, prog and url, which is the order
                     ' carica reads them back. The progress bar and ids are not saved.
-                    writer.WriteLine(item.nome & vbNewLine & item.prog & vbNewLine & item.url)
+                    writer.WriteLine(codapuntate(i).nome & vbNewLine & codapuntate(i).prog & vbNewLine & codapuntate(i).url)
                 Next
                 status.Text = "CODA SALVATA!"
                 writer.Close()
@@ -239,8 +235,6 @@ Public Class ReloadMe
     End Function
 
     Public Function controllapalinsesto_OLD() As Boolean
-        Dim linea As String
-        Dim lineana As String = ""
 
         Dim xmlstream As StreamReader = getfile(paladdress)
         If Not xmlstream Is Nothing Then
@@ -287,8 +281,6 @@ Public Class ReloadMe
     ''' own the returned reader.
     ''' </summary>
     Private Function getfile(ByVal url As String) As System.IO.StreamReader
-        Dim riga As String = ""
-        Dim i As Integer = 0
         Dim myreq As WebRequest
         Dim myresp As WebResponse
         Try
@@ -356,7 +348,7 @@ Public Class ReloadMe
                 puntat.nomeprogramma = palinsesto(programmi.SelectedIndex).nome
 
                 pos1 = riga.IndexOf("idaudio=") + 8
-                pos2 = riga.IndexOf("""" & ">")
+                pos2 = riga.IndexOf(""">")
                 puntat.id_puntata = Integer.Parse(riga.Substring(pos1, pos2 - pos1).Trim)
 
                 puntat.url = ""
@@ -429,7 +421,6 @@ Public Class ReloadMe
             End If
         Loop
         Label4.Text = listapuntatericerca.Count.ToString & " puntate disponibili. Doppio click per accodare."
-        i = 0
     End Sub
 
     Private Sub programmi_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles programmi.SelectedIndexChanged
@@ -440,15 +431,13 @@ Public Class ReloadMe
             ' Negative ids come from the old schedule and are read as a feed. Ids 0 and above are
             ' scraped from the page.
             If palinsesto(pos).id < 0 Then
-                Dim s1 As String = palinsesto(pos).url
-                Dim str As StreamReader = Me.getfile(s1)
+                Dim str As StreamReader = Me.getfile(palinsesto(pos).url)
                 If Not str Is Nothing Then
                     Me.parse(str)
                     str.Close()
                 End If
             Else
-                Dim lnk As String = palinsesto(pos).url
-                Dim str As StreamReader = getfile(lnk)
+                Dim str As StreamReader = getfile(palinsesto(pos).url)
                 If Not str Is Nothing Then
                     Me.parse_web(str)
                     str.Close()
@@ -529,11 +518,9 @@ Public Class ReloadMe
             Invoke(New Action(Of Long)(AddressOf Downloader_AmountDownloadedChanged), iNewProgress)
             Exit Sub
         End If
-        Dim item As oggettoincoda
-        item = codapuntate(puntatacorr)
-        ' item is a copy of the structure, but barra is a reference to the same ProgressBar, so
-        ' setting Value here updates the bar shown in the queue.
-        item.barra.Value = Convert.ToInt32(iNewProgress)
+        ' The list hands back a copy of the structure, but barra is a reference to the same
+        ' ProgressBar, so setting Value here updates the bar shown in the queue.
+        codapuntate(puntatacorr).barra.Value = Convert.ToInt32(iNewProgress)
         x = iNewProgress
         scaricacoda.Enabled = False
         Me.Text = WebFileDownloader.FormatFileSize(iNewProgress) & " / " & WebFileDownloader.FormatFileSize(Me.codapuntate(Me.puntatacorr).barra.Maximum)
@@ -546,7 +533,7 @@ Public Class ReloadMe
     Private Sub ontimer() Handles Timer1.Tick
         ' Timer1 ticks every 500 ms, so the bytes gained in one tick divided by 512 give KB per
         ' second. For example, 262144 bytes in a tick gives 512 KB/s.
-        speed = Math.Floor((x - x0) / 512).ToString
+        speed = Math.Floor((x - x0) / 512)
         'scrritta per icona sulla barra delle applicazioni
         iconabarra.Text = "Reloadme! " & version & vbNewLine & (puntatacorr + 1).ToString & "/" & codapuntate.Count.ToString & " " & speed.ToString & "KB/s"
         x0 = x
@@ -692,7 +679,7 @@ Public Class ReloadMe
             If Downloader.DownloadFileWithProgress(Me.codapuntate(puntatacorr).url, fstream) Then
                 fstream.Close()
                 stato.Text = "Inserimento ID3..."
-                If File.Exists((Me.percorsifile(puntatacorr))) Then
+                If File.Exists(Me.percorsifile(puntatacorr)) Then
                     Try
                         Me.id3set(Me.percorsifile(puntatacorr), codapuntate(puntatacorr).prog, nome, codapuntate(puntatacorr).piclnk)
                         stato.Text = "Inserimento tag ID3... OK!"
@@ -818,9 +805,8 @@ Public Class ReloadMe
     End Sub
 
     Private Sub pathchoose_Click(ByVal sender As Object, ByVal e As EventArgs) Handles pathchoose.Click
-        Dim a As DialogResult = scegli.ShowDialog
-        If a = DialogResult.OK Then
-            percorso = scegli.SelectedPath.ToString
+        If scegli.ShowDialog = DialogResult.OK Then
+            percorso = scegli.SelectedPath
             perc.Text = percorso
         End If
     End Sub
@@ -833,11 +819,7 @@ Public Class ReloadMe
         Dim writer As StreamWriter = File.CreateText("queue.ini")
         Dim i As Integer
         For i = 0 To codapuntate.Count - 1
-            Dim item As New oggettoincoda
-            item.nome = codapuntate(i).nome
-            item.prog = codapuntate(i).prog
-            item.url = codapuntate(i).url
-            writer.WriteLine(item.nome & vbNewLine & item.prog & vbNewLine & item.url)
+            writer.WriteLine(codapuntate(i).nome & vbNewLine & codapuntate(i).prog & vbNewLine & codapuntate(i).url)
         Next
         writer.Close()
         status.Text = "CODA SALVATA!"

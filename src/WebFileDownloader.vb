@@ -149,7 +149,7 @@ Public Class WebFileDownloader
                     Case Is < 10000000
                         Return (Size / MegaByte / KiloByte).ToString("N") & "GB"
                     Case Else
-                        Return CStr(0)
+                        Return "0"
                 End Select
             End If
         Catch ex As Exception

@@ -136,19 +136,8 @@ Public Class ReloadMe
         My.Settings.instantdnl = scaricasubito.Checked
         My.Settings.Save()
         If saveonexit.Checked Then
-            If Not codapuntate.Count = 0 Then
-                ' This writes queue.ini in the current directory, the file salva writes and carica
-                ' reads.
-                Dim writer As StreamWriter = File.CreateText("queue.ini")
-                Dim i As Integer
-                For i = 0 To codapuntate.Count - 1
-                    ' Each item is written as three lines, nome, prog and url, which is the order
-                    ' carica reads them back. The progress bar and ids are not saved.
-                    writer.WriteLine(codapuntate(i).nome & vbNewLine & codapuntate(i).prog & vbNewLine & codapuntate(i).url)
-                Next
-                status.Text = "CODA SALVATA!"
-                writer.Close()
-            End If
+            ' The queue is saved as salva saves it, to queue.ini, which carica reads.
+            salva_Click(Nothing, Nothing)
         End If
         iconabarra.Dispose()
 
@@ -819,6 +808,8 @@ Public Class ReloadMe
         Dim writer As StreamWriter = File.CreateText("queue.ini")
         Dim i As Integer
         For i = 0 To codapuntate.Count - 1
+            ' Each item is written as three lines, nome, prog and url, which is the order carica
+            ' reads them back. The progress bar and ids are not saved.
             writer.WriteLine(codapuntate(i).nome & vbNewLine & codapuntate(i).prog & vbNewLine & codapuntate(i).url)
         Next
         writer.Close()
